@@ -17,9 +17,22 @@ Public Class DCDataTable
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Writes the classes whose DCRules match one of DCComps (in any case) to the file, leaving out ignored ones.
+    ''' Nothing is written for a blank name, a missing folder or no match; the file's old content goes.
+    ''' </summary>
     Public Sub ExtractToFile(ByVal DCComps as List (Of String), ByVal FileName As String)
-        MsgBox("ExtractToFile called")
-        Return
+        Try
+            If String.IsNullOrWhiteSpace(FileName) OrElse Not Directory.Exists(Path.GetDirectoryName(FileName)) Then Return
+            Dim Wanted As List(Of String) = DCComps.ConvertAll(Function(Comp) Comp.ToLower())
+            Dim Selected As New Dictionary(Of Integer, DCData)
+            For Each KVP As KeyValuePair(Of Integer, DCData) In DCDataDict
+                If Not KVP.Value.Ignore AndAlso Wanted.Remove(KVP.Value.DCRules.ToLower()) Then Selected.Add(KVP.Key, KVP.Value)
+            Next
+            If Selected.Count <> 0 Then JSONFunctions.JSONSaveObjectToFile(Selected, FileName)
+        Catch ex As Exception
+            UXError.UXE("DCDT:ETF", ex)
+        End Try
     End Sub
 
     Public Function GetCompClassData( ClassOID as Integer ) As DCData
@@ -30,9 +43,19 @@ Public Class DCDataTable
         Return DCDataDict(ClassOID)
     End Function
 
+    ''' <summary>
+    ''' Adds or harmonises each class of the file whose DCRules is one of DCComps.
+    ''' </summary>
     Public Sub MergeFromFile(ByVal DCComps as List (Of String), ByVal FileName As String)
-        MsgBox("MegeFromFile")
-        Return
+        If DCComps Is Nothing OrElse String.IsNullOrWhiteSpace(FileName) OrElse Not File.Exists(FileName) Then Return
+        Try
+            Dim FileDict As Dictionary(Of Integer, DCData) = JSONFunctions.JSONLoadObjectFromFile(Of Dictionary(Of Integer, DCData))(FileName)
+            For Each KVP As KeyValuePair(Of Integer, DCData) In FileDict
+                If DCComps.Contains(KVP.Value.DCRules) Then UpdateDCDataDict(KVP.Key, KVP.Value)
+            Next
+        Catch ex As Exception
+            UXError.UXE("DCDT:MFF", ex)
+        End Try
     End Sub
 
     ''' <summary>
