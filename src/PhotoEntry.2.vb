@@ -34,6 +34,11 @@ Partial Public Class PhotoEntry
   Public Property Password As String
 
   ''' <summary>
+  ''' The address that requests are posted to, PEURL unless it is set
+  ''' </summary>
+  Public Property ServiceURL As String = PEURL
+
+  ''' <summary>
   ''' The version of this library
   ''' </summary>
   Public Shared ReadOnly Property GetLibVersion As String
@@ -122,7 +127,7 @@ Partial Public Class PhotoEntry
         JP = JSONFunctions.JSONDefaultParams()
       End If
       Dim ReqJSON As String = JSON.ToJSON(Req, JP)
-      Dim WReq As WebRequest = WebRequest.Create(PEURL)
+      Dim WReq As WebRequest = WebRequest.Create(ServiceURL)
       Dim DataStream As Stream = Nothing
       WReq.Method = "POST"
       Dim Status As String
