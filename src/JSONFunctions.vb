@@ -1,5 +1,3 @@
-Imports fastJSON
-
 ''' <summary>
 ''' Converts the library's objects to and from the JSON of the PhotoEntry service and of the mapping files
 ''' </summary>

@@ -86,6 +86,8 @@ Public Class MappingTests
         Dim Table As New DCDataTable("")
         Assert.Null(Table.GetCompClassData(7))
         Table.UpdateDCDataDict(7, New DCData With {.CompOID = 12, .DCRules = "PDI", .MappingState = MappingStates.OK})
+        Assert.Contains("""MappingState"":3,", Table.ToJSON())
+        Assert.DoesNotContain("$type", Table.ToJSON())
         Dim Copy As New DCDataTable(Table.ToJSON())
         Assert.Equal(12, Copy.GetCompClassData(7).CompOID)
         Assert.Equal("PDI", Copy.GetCompClassData(7).DCRules)

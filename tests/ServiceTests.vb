@@ -1,5 +1,3 @@
-Imports PhotoEntryService
-
 ''' <summary>
 ''' The six API calls of PhotoEntry against the service stand-in, started afresh on loopback for each test
 ''' </summary>

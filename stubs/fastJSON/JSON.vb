@@ -1,7 +1,5 @@
 ' Stands in for the fastJSON library, which no package registry reachable here serves. It holds only
 ' the members that PhotoEntryLib calls and hands the work on to Newtonsoft.Json.
-Imports Newtonsoft.Json
-Imports Newtonsoft.Json.Converters
 
 ''' <summary>
 ''' How ToJSON writes an object.
