@@ -120,7 +120,7 @@ Public Class PEDCTable
     ''' </summary>
     ''' <param name="DCComps">The comp that this mapping is to be made of</param>
     ''' <param name="FileName">Full or empty path to the datafile that contains the data</param>
-    ''' <remarks>Only comps with a DCrules that matches one of the DCComps entries are read in.
+    ''' <remarks>Only comps with a DCrules that matches one of the DCComps entries (in any case) are read in.
     ''' Existing entries with the same key will be replaced with the new mapped version. The table is saved after the merge</remarks>
     Public Sub MergeFromFile(ByVal DCComps As List(Of String), ByVal FileName As String)
         Dim JSONText As String
@@ -139,7 +139,7 @@ Public Class PEDCTable
                     DCMap = New Dictionary(Of String, PhotoEntry.PEMaximumEntries)
                 End If
                 For Each KVP As KeyValuePair(Of String, PhotoEntry.PEMaximumEntries) In NewMap
-                    If DCComps.Contains(KVP.Value.DC.DCRules) Then
+                    If DCComps.Contains(KVP.Value.DC.DCRules, StringComparer.OrdinalIgnoreCase) Then
                         If DCMap.ContainsKey(KVP.Key) Then
                             DCMap(KVP.Key) = KVP.Value
                         Else

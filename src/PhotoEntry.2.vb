@@ -166,18 +166,27 @@ Partial Public Class PhotoEntry
       If ErrResp IsNot Nothing Then
         Code = CInt(CType(ErrResp, HttpWebResponse).StatusCode)
       End If
+      JSONReply = ""
       If Code = 400 Then
         Dim ErrStream As Stream = ErrResp.GetResponseStream()
         Dim ErrReader As New StreamReader(ErrStream)
         JSONReply = ErrReader.ReadToEnd()
-        Res = ToResult(JSON.ToObject(Of Response)(JSONReply))
+        ErrReader.Close()
+        Try
+          Res = ToResult(JSON.ToObject(Of Response)(JSONReply))
+        Catch
+          Dim Desc As String = CType(ErrResp, HttpWebResponse).StatusDescription
+          Res = New Response(Code, Desc, Desc, "")
+        End Try
       ElseIf ErrResp Is Nothing Then
         Res = New Response(RESULTCODERQFAIL, "Network connection problem", "Network connection problem", "")
       Else
         Dim Desc As String = CType(ErrResp, HttpWebResponse).StatusDescription
         Res = New Response(Code, Desc, Desc, "")
       End If
-      JSONReply = ""
+      If ErrResp IsNot Nothing Then
+        ErrResp.Close()
+      End If
     Catch ex As Exception
       Res = New Response(RESULTCODERQFAIL, ex.Message, ex.Message, "")
       JSONReply = ""

@@ -6,12 +6,12 @@ Public Class DCDataTable
     Private TableJSON As String = Nothing
 
     Public Sub New( JSON as String )
-        ' Blank or missing JSON leaves the table empty rather than Nothing, so lookups and adds
+        ' Blank, missing or null JSON leaves the table empty rather than Nothing, so lookups and adds
         ' still work.
         If String.IsNullOrWhiteSpace(JSON) Then Return
         TableJSON = JSON
         Try
-            DCDataDict = JSONFunctions.JSONTextToObject(Of Dictionary(Of Integer, DCData))(TableJSON)
+            DCDataDict = If(JSONFunctions.JSONTextToObject(Of Dictionary(Of Integer, DCData))(TableJSON), DCDataDict)
         Catch ex As Exception
             UXError.UXE( "DCDT:New", ex)
         End Try
@@ -44,14 +44,14 @@ Public Class DCDataTable
     End Function
 
     ''' <summary>
-    ''' Adds or harmonises each class of the file whose DCRules is one of DCComps.
+    ''' Adds or harmonises each class of the file whose DCRules is one of DCComps (in any case).
     ''' </summary>
     Public Sub MergeFromFile(ByVal DCComps as List (Of String), ByVal FileName As String)
         If DCComps Is Nothing OrElse String.IsNullOrWhiteSpace(FileName) OrElse Not File.Exists(FileName) Then Return
         Try
             Dim FileDict As Dictionary(Of Integer, DCData) = JSONFunctions.JSONLoadObjectFromFile(Of Dictionary(Of Integer, DCData))(FileName)
             For Each KVP As KeyValuePair(Of Integer, DCData) In FileDict
-                If DCComps.Contains(KVP.Value.DCRules) Then UpdateDCDataDict(KVP.Key, KVP.Value)
+                If DCComps.Contains(KVP.Value.DCRules, StringComparer.OrdinalIgnoreCase) Then UpdateDCDataDict(KVP.Key, KVP.Value)
             Next
         Catch ex As Exception
             UXError.UXE("DCDT:MFF", ex)

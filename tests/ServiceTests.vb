@@ -114,9 +114,14 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub NoServiceGivesRequestFailed()
-        Service.Close()
+    Public Sub WrongPathOrNoServiceGivesAFailedResponse()
         Dim Groups As List(Of PECompetitionGroup) = Nothing
+        Dim URL As String = PE.ServiceURL
+        ' The listener answers a path it does not serve with 400 and a page that is not JSON
+        PE.ServiceURL = URL.Replace("/ws/", "/none/")
+        Assert.Equal("Bad Request", PE.CompetitionGroupsList(Groups).resultDescription)
+        PE.ServiceURL = URL
+        Service.Close()
         Assert.Equal(20, PE.CompetitionGroupsList(Groups).resultCode)
     End Sub
 
