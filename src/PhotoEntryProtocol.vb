@@ -70,12 +70,12 @@ Partial Public Class PhotoEntry
   ''' </summary>
   Public Shared Sub SetSecurityProtocols(Optional ByVal NewProtocol As SecurityProtocolType = SecurityProtocolType.Tls12)
     NewProtocol = NewProtocol And Not (SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11)
-    If CInt(NewProtocol) = 0 Then
+    If NewProtocol = 0 Then
       NewProtocol = SecurityProtocolType.Tls12
     End If
     Dim Current As SecurityProtocolType = ServicePointManager.SecurityProtocol
     Current = Current And Not (SecurityProtocolType.Ssl3 Or SecurityProtocolType.Tls Or SecurityProtocolType.Tls11)
-    If CInt(Current) = 0 Then
+    If Current = 0 Then
       Current = NewProtocol
     End If
     ServicePointManager.SecurityProtocol = Current
@@ -164,10 +164,10 @@ Partial Public Class PhotoEntry
       Dim Code As Integer = 0
       Dim ErrResp As WebResponse = ex.Response
       If ErrResp IsNot Nothing Then
-        Code = CInt(CType(ErrResp, HttpWebResponse).StatusCode)
+        Code = CType(ErrResp, HttpWebResponse).StatusCode
       End If
       JSONReply = ""
-      If Code = 400 Then
+      If Code = HttpStatusCode.BadRequest Then
         Dim ErrStream As Stream = ErrResp.GetResponseStream()
         Dim ErrReader As New StreamReader(ErrStream)
         JSONReply = ErrReader.ReadToEnd()

@@ -47,12 +47,12 @@ Public Class PhotoEntryService
             Catch ex As HttpListenerException
                 Return
             End Try
-            Dim Status As Integer = 200
+            Dim Status As Integer = HttpStatusCode.OK
             Dim Reply As Object
             Try
                 Reply = Answer(New StreamReader(Context.Request.InputStream).ReadToEnd(), Status)
             Catch ex As Exception
-                Status = 500
+                Status = HttpStatusCode.InternalServerError
                 Reply = New Response(Status, ex.Message, ex.Message, Nothing)
             End Try
             Dim Bytes As Byte() = Encoding.UTF8.GetBytes(JSONFunctions.JSONObjectToText(Reply, False))
@@ -85,7 +85,7 @@ Public Class PhotoEntryService
 
         If Reason Is Nothing AndAlso Array.IndexOf(Actions, Header.action) < 0 Then Reason = "Unknown action " & Header.action
         If Reason IsNot Nothing Then
-            Status = 400
+            Status = HttpStatusCode.BadRequest
             Return New Response(INVALIDREQUEST, "Invalid request", "The request was not processed", Reason)
         End If
 
