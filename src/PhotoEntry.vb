@@ -74,7 +74,7 @@ Partial Public Class PhotoEntry
         Req.userID = UserName
         Req.password = Password
         Dim JSONReply As String = Nothing
-        APIAction(Req, JSONReply, Res, Nothing)
+        APIAction(Req, JSONReply, Res)
         If Res Is Nothing Then
             GroupsList = JSON.ToObject(Of PECompetitionGroups)(JSONReply).competitionGroupList
         Else
@@ -104,7 +104,7 @@ Partial Public Class PhotoEntry
         Req.competitionGroupOID = GroupOID
         Req.includeInactive = IncludeInactive
         Dim JSONReply As String = Nothing
-        APIAction(Req, JSONReply, Res, Nothing)
+        APIAction(Req, JSONReply, Res)
         If Res Is Nothing Then
             CompsList = JSON.ToObject(Of PECompetitions)(JSONReply).competitionList
         Else
@@ -136,7 +136,7 @@ Partial Public Class PhotoEntry
         Req.password = Password
         Req.competitionOID = CompOID
         Dim JSONReply As String = Nothing
-        APIAction(Req, JSONReply, Res, Nothing)
+        APIAction(Req, JSONReply, Res)
         If Res Is Nothing Then
             EntryList = JSON.ToObject(Of PEEntries)(JSONReply).entryList
         Else
@@ -168,7 +168,7 @@ Partial Public Class PhotoEntry
                                   ByVal EntryList As List(Of PEUploadEntryElement),
                                   ByRef ULResponse As PEUploadResponse) As Response
         Dim Req As New PEuploadResults
-        Dim Res As New Response
+        Dim Res As Response = Nothing
         Req.apiKey = MyApiKey
         Req.clientSoftwareVersion = MyClientVersion
         Req.userID = UserName
@@ -177,7 +177,7 @@ Partial Public Class PhotoEntry
         Req.lenient = True
         Req.entryList = EntryList
         Dim JSONReply As String = Nothing
-        APIAction(Req, JSONReply, Res, Nothing)
+        APIAction(Req, JSONReply, Res)
         If Res Is Nothing Then
             ULResponse = JSON.ToObject(Of PEUploadResponse)(JSONReply)
         Else
@@ -201,7 +201,7 @@ Partial Public Class PhotoEntry
     ''' systen the status should be changed to Closed; after AutFinalisation the status should be set to Judged.</remarks>
     Public Function UpdateCompStatus(ByVal CompOID As Integer, ByVal NewStatus As CompStatus) As Response
         Dim Req As New PEupdateCompStatus
-        Dim Res As New Response
+        Dim Res As Response = Nothing
         Req.apiKey = MyApiKey
         Req.clientSoftwareVersion = MyClientVersion
         Req.userID = UserName
@@ -209,7 +209,7 @@ Partial Public Class PhotoEntry
         Req.competitionOID = CompOID
         Req.competitionStatus = NewStatus
         Dim JSONReply As String = Nothing
-        APIAction(Req, JSONReply, Res, Nothing)
+        APIAction(Req, JSONReply, Res)
         Return Res
     End Function
 
@@ -230,7 +230,7 @@ Partial Public Class PhotoEntry
     ''' will not be added.</remarks>
     Public Function UpdateCompAPI(ByVal CompOID As Integer, Optional ByVal API1 As String = Nothing, Optional ByVal API2 As String = Nothing) As Response
         Dim Req As New PEupdateCompAPI
-        Dim Res As New Response
+        Dim Res As Response = Nothing
         Req.apiKey = MyApiKey
         Req.clientSoftwareVersion = MyClientVersion
         Req.userID = UserName
@@ -239,7 +239,7 @@ Partial Public Class PhotoEntry
         Req.competitionAPI1 = API1
         Req.competitionAPI2 = API2
         Dim JSONReply As String = Nothing
-        APIAction(Req, JSONReply, Res, Nothing)
+        APIAction(Req, JSONReply, Res)
         Return Res
     End Function
 
